@@ -7,11 +7,11 @@ Module MTimeCheck
     Public Const SW_TERGET_VERSION As String = "SW2023/SW2024/SW2025"
     Public Const TRIAL_DURATION As String = "30"
 
-    Private Declare Function sShowCountDownDialog Lib "btm64si.dll" (ByVal szProgramID As String, ByVal sMode As String) As Boolean
+    Friend Declare Function sShowCountDownDialog Lib "btm64si.dll" (ByVal szProgramID As String, ByVal sMode As String) As Boolean
 
     Private Declare Function swRegularLicenseCheck2 Lib "btm64si.dll" (ByVal szProgramID As String) As Boolean
 
-    Private Declare Function sEnviromentInitialize Lib "btm64si.dll" (ByVal szProgramID As String, ByVal szTrialOnly As String _
+    Friend Declare Function sEnviromentInitialize Lib "btm64si.dll" (ByVal szProgramID As String, ByVal szTrialOnly As String _
         , ByVal szTarget As String, ByVal szUseDay As String) As Boolean
 
     Public ReadOnly DefautDate As Date = CDate("2010/03/01")
