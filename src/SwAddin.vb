@@ -144,6 +144,7 @@ Public Class SwAddin
 
         'Setup callbacks
         iSwApp.SetAddinCallbackInfo(0, Me, addinID)
+        iCmdMgr = iSwApp.GetCommandManager(Cookie)
 
         SwEventPtr = iSwApp
 
@@ -201,6 +202,7 @@ Public Class SwAddin
 
         iSwApp.AddMenuItem3(swDocumentTypes_e.swDocPART, addinID, "標準平歯車作成ツール@コレクションキットR", 0, "Gear", "GearEnable", "標準平歯車作成ツール", "")
         Ckit.g_AddinMenuSW = 1
+        AddCommandMgr()
 
         Dim i, cnt As Integer
         Dim sta2
@@ -228,7 +230,8 @@ Public Class SwAddin
 
     Public Function DisconnectFromSW() As Boolean Implements SolidWorks.Interop.swpublished.SwAddin.DisconnectFromSW
 
-        ' Only the part menu item is removed here. The licence menu items stay.
+        ' Only the command group and the part menu item are removed here. The licence menu items stay.
+        RemoveCommandMgr()
         iSwApp.RemoveMenu(swDocumentTypes_e.swDocPART, "標準平歯車作成ツール@コレクションキットR", "")
         iSwApp = Nothing
         'The addin _must_ call GC.Collect() here in order to retrieve all managed code pointers 
