@@ -108,24 +108,24 @@ Module Gear_Module
                      SetRelationsFlag1, SetRelationsFlag2)
 
             '押し出しチェックが入っていれば押し出しする
-            If calParam.extrudeFlag = 1 Then
+            If calParam.extrudeFlag = 1 And DrawGearRetval(0) = 0 Then
                 ' This is reached only with extrudeFlag 1, which VariableSet allows only for
-                ' depths from 1 to 400. It runs regardless of the DrawMain result.
+                ' depths from 1 to 400, and only when the gear was drawn.
                 ExtrudeSketch(swModel, calParam.extrudeVal)
             Else
                 swModel.EditSketch()
             End If
 
 
-            ' Only −1 from drawing maps to −3. A −2 for existing sketch geometry leaves the code
-            ' at 0.
-            If DrawGearRetval(0) = -1 Then
+            ' A drawing that stopped, −1 for no active sketch or −2 for existing sketch geometry,
+            ' maps to −3.
+            If DrawGearRetval(0) < 0 Then
                 MyPlanetype = -3
             End If
         End If
 
         ' Element 0 of the result is the code: 0 drawn, −1 input rejected, −2 flanks intersect, −3
-        ' no active sketch while drawing. Element 1 is the DrawMain result, or Nothing if drawing
+        ' drawing stopped (no active sketch, or geometry already in it). Element 1 is the DrawMain result, or Nothing if drawing
         ' never ran.
         DrawGearRetArray(0) = MyPlanetype
         DrawGearRetArray(1) = DrawGearRetval
@@ -1360,7 +1360,7 @@ Module Gear_Module
         p1.y = sp.y + (0)
         Dim myseg As SketchSegment
 
-        myseg = swModel.SketchManager.CreateCircle(p1.x, p1.y, 0.0#, r * 0.5 * Tol1, 0.0#, 0.0#)
+        myseg = swModel.SketchManager.CreateCircle(p1.x * Tol1, p1.y * Tol1, 0.0#, (p1.x + r * 0.5) * Tol1, p1.y * Tol1, 0.0#)
         myseg.ConstructionGeometry = True
 
         DrawPitchCir = 0
