@@ -95,7 +95,8 @@ Public Class CreateGearForm
 
     End Sub
 
-    Private Sub ComboBox_m_TextChanged(sender As Object, e As EventArgs) Handles ComboBox_m.TextChanged
+    ' Mono raises no TextChanged when a drop-down list's selection changes, so the selection is handled too.
+    Private Sub ComboBox_m_TextChanged(sender As Object, e As EventArgs) Handles ComboBox_m.TextChanged, ComboBox_m.SelectedIndexChanged
         Dim D_m, D_x, db, d As Double
         Dim D_i As Integer
 
