@@ -247,11 +247,6 @@ Namespace SolidWorks.Interop.sldworks
         Public Function GetUserPreferenceInteger(ByVal userPreferenceValue As Integer, ByVal userPreferenceOption As Integer) As Integer
             Return model.Preferences(userPreferenceValue)
         End Function
-
-        Public Function SetUserPreferenceInteger(ByVal userPreferenceValue As Integer, ByVal userPreferenceOption As Integer, ByVal value As Integer) As Boolean
-            model.Preferences(userPreferenceValue) = value
-            Return True
-        End Function
     End Class
 
     Public Class SelectionMgr
@@ -381,7 +376,7 @@ Namespace SolidWorks.Interop.sldworks
 
         ' A circle is an arc whose radius is the distance from the center to the given point.
         Public Function CreateCircle(ByVal xc As Double, ByVal yc As Double, ByVal zc As Double, ByVal xp As Double, ByVal yp As Double, ByVal zp As Double) As SketchSegment
-            Return Add(New SketchArc With {.Center = {xc, yc, zc}, .Radius = Math.Sqrt((xp - xc) ^ 2 + (yp - yc) ^ 2 + (zp - zc) ^ 2), .IsCircle = True})
+            Return Add(New SketchArc With {.Center = {xc, yc, zc}, .Radius = Math.Sqrt((xp - xc) ^ 2 + (yp - yc) ^ 2 + (zp - zc) ^ 2)})
         End Function
 
         ' Takes x, y, z for each point in turn.
@@ -441,7 +436,6 @@ Namespace SolidWorks.Interop.sldworks
         Inherits SketchSegment
         Public Center, Start, [End] As Double()
         Public Radius As Double
-        Public IsCircle As Boolean
 
         Public Overrides Function [GetType]() As Integer
             Return swSketchSegments_e.swSketchARC
