@@ -63,6 +63,11 @@ Module Gear_Module
         '歯車用の最終座標計算を行く
         Dim CalGearRetArray = CalcGear(calParam, TempFile)
         If CalGearRetArray Is Nothing Then
+            ' The temporary files are closed here too, or the next run can't write them.
+            TempFile.swFile_SP.Close()
+            TempFile.swFile_Line.Close()
+            TempFile.swFile_ARC.Close()
+            TempFile.swFile_Log.Close()
             MessageBox.Show("インボリュート図形が交差します。パラメータを見直して下さい", "標準平歯車作成ツール", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             MyPlanetype = -2
             DrawGearRetArray(0) = MyPlanetype

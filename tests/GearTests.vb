@@ -185,11 +185,12 @@ Public Class GearTests
     End Sub
 
     <Fact>
-    Public Sub Run_WithFlanksCrossingBeforeTheTip_ShowsTheIntersectionAndDrawsNothing()
+    Public Sub Run_WithFlanksCrossingBeforeTheTip_ShowsTheIntersectionAndDrawsNothing_AndTheNextRunDraws()
         Dim stillOpen As Boolean
         Assert.Contains("交差", Assert.Single(Run("1", "10", "45", "2", False, stillOpen)))
         Assert.True(stillOpen)
         Assert.Empty(Drawn)
+        Assert.Equal({"終了しました。"}, Run("1", "20", "20", "2", False))
     End Sub
 
     <Fact>
