@@ -130,8 +130,8 @@ Module Gear_Module
         End If
 
         ' Element 0 of the result is the code: 0 drawn, −1 input rejected, −2 flanks intersect, −3
-        ' drawing stopped (no active sketch, or geometry already in it). Element 1 is the DrawMain result, or Nothing if drawing
-        ' never ran.
+        ' drawing stopped (no active sketch, or geometry already in it). Element 1 is the DrawMain
+        ' result, or Nothing if drawing never ran.
         DrawGearRetArray(0) = MyPlanetype
         DrawGearRetArray(1) = DrawGearRetval
 

@@ -374,9 +374,9 @@ Namespace SolidWorks.Interop.sldworks
                                            .Start = {xp1, yp1, zp1}, .End = {xp2, yp2, zp2}})
         End Function
 
-        ' A circle is an arc whose radius is the distance from the center to the given point.
+        ' A circle is an arc that starts and ends at the given point.
         Public Function CreateCircle(ByVal xc As Double, ByVal yc As Double, ByVal zc As Double, ByVal xp As Double, ByVal yp As Double, ByVal zp As Double) As SketchSegment
-            Return Add(New SketchArc With {.Center = {xc, yc, zc}, .Radius = Math.Sqrt((xp - xc) ^ 2 + (yp - yc) ^ 2 + (zp - zc) ^ 2)})
+            Return CreateArc(xc, yc, zc, xp, yp, zp, xp, yp, zp, 1)
         End Function
 
         ' Takes x, y, z for each point in turn.
