@@ -1366,7 +1366,8 @@ Module Gear_Module
         Dim myseg As SketchSegment
 
         myseg = swModel.SketchManager.CreateCircle(p1.x * Tol1, p1.y * Tol1, 0.0#, (p1.x + r * 0.5) * Tol1, p1.y * Tol1, 0.0#)
-        myseg.ConstructionGeometry = True
+        ' With no active sketch no circle is made; DrawGeo then reports the missing plane.
+        If myseg IsNot Nothing Then myseg.ConstructionGeometry = True
 
         DrawPitchCir = 0
 

@@ -356,10 +356,11 @@ Namespace SolidWorks.Interop.sldworks
             End Get
         End Property
 
-        ' A segment made with no active sketch belongs to none.
+        ' With no active sketch nothing is made, and Nothing is returned.
         Private Function Add(Of T As SketchSegment)(ByVal segment As T) As T
+            If model.ActiveSketch Is Nothing Then Return Nothing
             segment.Model = model
-            If model.ActiveSketch IsNot Nothing Then model.ActiveSketch.Segments.Add(segment)
+            model.ActiveSketch.Segments.Add(segment)
             Return segment
         End Function
 
