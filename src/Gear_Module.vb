@@ -1832,12 +1832,7 @@ Module Gear_Module
         r = Param.d / 2
         LogWrite1(r, Param.rg, TempFile.swFile_Log, "基準ピッチ円半径")
 
-        If Param.calType = 0 Then
-            TheFaiBuf = GetTheta_fai(r, Param.rg)
-        Else
-            TheFaiBuf = GetTheta_fai(r, Param.df * 0.5)
-
-        End If
+        TheFaiBuf = GetTheta_fai(r, Param.rg)
 
         tanFai = TheFaiBuf(2)
         fai = TheFaiBuf(3)
@@ -1856,7 +1851,8 @@ Module Gear_Module
         If Param.calType = 0 Then
             cp = RotatePoint(Param.rg, 0, EndStartTheta * -1)
         Else
-            cp = RotatePoint(Param.df * 0.5, 0, EndStartTheta * -1)
+            ' The flank's involute reaches the root circle at the polar angle inv θ there.
+            cp = RotatePoint(Param.df * 0.5, 0, GetTheta_fai(Param.df * 0.5, Param.rg)(2) - EndStartTheta)
         End If
 
         pointArray1(0) = SetPoint3DClass(cp.x, cp.y, 0)

@@ -180,6 +180,18 @@ Public Class GearTests
         Dim splines = Drawn.OfType(Of SketchSpline).ToList()
         Assert.Equal(90, splines.Count)
         Assert.All(splines, Sub(s) Assert.Equal(0.02125, Math.Sqrt(s.Points(0) ^ 2 + s.Points(1) ^ 2), 6))
+        ' Every flank point, the first on the root included, lies on the involute of the base circle
+        ' that leaves the tooth πm/2 thick on the pitch circle: φ ∓ inv θ(r) = ∓(π/2z + inv 20°)
+        ' modulo the pitch angle.
+        Dim rg = 22.5 * Math.Cos(Math.PI / 9), phase = Math.PI / 90 + Math.Tan(Math.PI / 9) - Math.PI / 9
+        Assert.All(splines, Sub(s)
+                                For k = 0 To s.Points.Length - 1 Step 3
+                                    Dim r = 1000 * Math.Sqrt(s.Points(k) ^ 2 + s.Points(k + 1) ^ 2), phi = Math.Atan2(s.Points(k + 1), s.Points(k))
+                                    Dim inv = Math.Tan(Math.Acos(rg / r)) - Math.Acos(rg / r)
+                                    Assert.InRange(Math.Min(Math.Abs(Math.IEEERemainder(phi - inv + phase, Math.PI / 22.5)),
+                                                            Math.Abs(Math.IEEERemainder(phi + inv - phase, Math.PI / 22.5))), 0, 0.000001)
+                                Next
+                            End Sub)
         Assert.Empty(Drawn.OfType(Of SketchLine))
         AssertDrawGearCsv(0, 90, 90)
     End Sub
