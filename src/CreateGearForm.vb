@@ -213,9 +213,8 @@ Public Class CreateGearForm
 
         Dim a As Double = Val(TextBox_a.Text)
 
-        ' The lower bound is exclusive, so a value such as 10.5 passes; setting e.Cancel keeps the
-        ' focus in the box.
-        If a <= 10.0 Or a > 45.0 Then
+        ' Both bounds are inclusive, as the message says; setting e.Cancel keeps the focus in the box.
+        If a < 11.0 Or a > 45.0 Then
             MessageBox.Show("圧力角は11以上45以下の値を入力して下さい", "標準平歯車作成ツール", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             e.Cancel = True
         End If

@@ -215,7 +215,7 @@ Module Gear_Module
         a_deg = Val(TextBox_a.Text)
 
         '圧力角は11以上45以下まで
-        If a_deg <= 10 Or a_deg > 45 Then
+        If a_deg < 11 Or a_deg > 45 Then
             MessageBox.Show("圧力角は11以上45以下の値を入力して下さい", "標準平歯車作成ツール", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
             Return Nothing
         End If

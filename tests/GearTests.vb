@@ -146,7 +146,7 @@ Public Class GearTests
                               Return CType(Raise(box, "OnValidating", New CancelEventArgs()), CancelEventArgs).Cancel
                           End Function
             Assert.Equal({False, True}, {cancels(z, "10"), cancels(z, "51")})
-            Assert.Equal({False, True}, {cancels(a, "10.5"), cancels(a, "10")})
+            Assert.Equal({False, True}, {cancels(a, "11"), cancels(a, "10.5")})
             Assert.Equal({False, False, True}, {cancels(depth, ""), cancels(depth, "1000"), cancels(depth, "1001")})
             Assert.Equal(3, boxes.Texts.Count)
             Assert.Contains("歯数", boxes.Texts(0))
