@@ -133,7 +133,8 @@ Public Class CreateGearForm
             End If
 
         Catch ex As Exception
-            ' An exception during creation closes the form without a message.
+            ' An exception during creation is reported, and the form closes.
+            MessageBox.Show("歯車を作成することができません。", "標準平歯車作成ツール")
             Me.Close()
         End Try
 
