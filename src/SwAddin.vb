@@ -173,6 +173,7 @@ Public Class SwAddin
                 lastD = CDate(CStr(swKey.GetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))))
                 t = CDate(Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss")) - lastD
                 If t.TotalSeconds >= 0.5 And t.TotalSeconds <= 30 Then
+                    swKey.Close()
                     Return False
                 End If
             End If
@@ -187,10 +188,12 @@ Public Class SwAddin
             MsgBox(stt, vbExclamation, "ＣＡＤ便利ツール")
             If swKey IsNot Nothing Then
                 swKey.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                swKey.Close()
             Else
                 Dim swKey1 As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.CurrentUser.CreateSubKey _
                 ("Software\CKIT\BTKIT0010100SWCK2010")
                 swKey1.SetValue("99", Format(My.Computer.Clock.LocalTime, "yyyy'/'MM'/'dd HH':'mm':'ss"))
+                swKey1.Close()
             End If
 
             Return False
