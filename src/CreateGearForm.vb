@@ -7,15 +7,11 @@ Imports SolidWorks.Interop.swconst
 Imports SolidWorksTools
 
 Public Class CreateGearForm
-    ''' <summary>
-    ''' Wired to Button1, the close button; Button1_Click further down handles Button2, the run
-    ''' button.
-    ''' </summary>
-    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button1.Click
+    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
         Me.Close()
     End Sub
 
-    Private Sub Form3_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub CreateGearForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         Dim D_m, D_x, D_z As Double
         Dim D_i As Integer
         Dim db As Double
@@ -115,7 +111,7 @@ Public Class CreateGearForm
 
     End Sub
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button2.Click
+    Private Sub Button2_Click(sender As Object, e As EventArgs) Handles Button2.Click
 
         Dim swApp As SldWorks = Ckit.swApplication
 
@@ -186,10 +182,7 @@ Public Class CreateGearForm
         TextBox_Base.Enabled = False
     End Sub
 
-    Private Sub Textbox_Valting()
-    End Sub
-
-    Private Sub Textbox_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox_a.KeyPress
+    Private Sub TextBox_a_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox_a.KeyPress
         ' Several periods can be typed; Val stops at the second one, so "20.5.1" reads as 20.5.
         If Not ((e.KeyChar >= "0"c AndAlso e.KeyChar <= "9"c) _
             OrElse e.KeyChar = ControlChars.Back _
@@ -199,7 +192,7 @@ Public Class CreateGearForm
         End If
     End Sub
 
-    Private Sub Textbox_KeyPress2(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox_extrude.KeyPress
+    Private Sub TextBox_extrude_KeyPress(sender As Object, e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox_extrude.KeyPress
 
         ' Only digits are allowed here, so a typed depth is always a whole number.
         If Not ((e.KeyChar >= "0"c AndAlso e.KeyChar <= "9"c) _
