@@ -12,8 +12,8 @@ Public Class CreateGearForm
     End Sub
 
     Private Sub CreateGearForm_Load(sender As Object, e As EventArgs) Handles MyBase.Load
-        Dim D_m, D_x, D_z As Double
-        Dim D_i As Integer
+        Dim D_m, D_a As Double
+        Dim D_z As Integer
         Dim db As Double
         Dim d As Double
         Dim MySB As New System.Text.StringBuilder(1024)
@@ -35,26 +35,26 @@ Public Class CreateGearForm
             ComboBox_m.Text = D_m.ToString()
 
             ModuleIni.GetPrivateProfileString("Pririmex_SWInvGear", "a", "0.0", MySB, MySB.Capacity, ModuleIni.iniFile)
-            D_x = Val(MySB.ToString)
-            If D_x = 0.0 Then
-                D_x = 20.0
+            D_a = Val(MySB.ToString)
+            If D_a = 0.0 Then
+                D_a = 20.0
             End If
-            TextBox_a.Text = D_x.ToString()
+            TextBox_a.Text = D_a.ToString()
 
             ModuleIni.GetPrivateProfileString("Pririmex_SWInvGear", "z", "0.0", MySB, MySB.Capacity, ModuleIni.iniFile)
             ' Val returns a Double, so assigning it to an Integer rounds, e.g. "20.6" gives 21.
-            D_i = Val(MySB.ToString)
-            If D_i = 0 Then
-                D_i = 20
+            D_z = Val(MySB.ToString)
+            If D_z = 0 Then
+                D_z = 20
             End If
-            TextBox_z.Text = D_i.ToString()
+            TextBox_z.Text = D_z.ToString()
 
             ' Example with m = 1, α = 20 and z = 20: d = 20 and db = 20 × cos 20° ≈ 18.794.
-            d = D_i * D_m
+            d = D_z * D_m
             TextBox_pitch.Text = d.ToString()
             TextBox_pitch.Enabled = False
 
-            db = d * Math.Cos(Gear_Module.deg2rad(D_x))
+            db = d * Math.Cos(Gear_Module.deg2rad(D_a))
             TextBox_Base.Text = db.ToString()
             TextBox_Base.Enabled = False
 
@@ -93,17 +93,16 @@ Public Class CreateGearForm
 
     ' Mono raises no TextChanged when a drop-down list's selection changes, so the selection is handled too.
     Private Sub ComboBox_m_TextChanged(sender As Object, e As EventArgs) Handles ComboBox_m.TextChanged, ComboBox_m.SelectedIndexChanged
-        Dim D_m, D_x, db, d As Double
-        Dim D_i As Integer
+        Dim D_m, D_a, db, d As Double
+        Dim D_z As Integer
 
         '値の更新
         D_m = Val(ComboBox_m.Text)
-        D_x = Val(TextBox_a.Text)
-        d = Val(TextBox_pitch.Text)
-        D_i = Val(TextBox_z.Text)
+        D_a = Val(TextBox_a.Text)
+        D_z = Val(TextBox_z.Text)
 
-        d = D_i * D_m
-        db = d * Math.Cos(Gear_Module.deg2rad(D_x))
+        d = D_z * D_m
+        db = d * Math.Cos(Gear_Module.deg2rad(D_a))
         TextBox_pitch.Text = d.ToString()
         TextBox_pitch.Enabled = False
         TextBox_Base.Text = db.ToString()
@@ -145,17 +144,16 @@ Public Class CreateGearForm
     End Sub
 
     Private Sub TextBox_z_TextChanged(sender As Object, e As EventArgs) Handles TextBox_z.TextChanged
-        Dim D_m, D_x, db, d As Double
-        Dim D_i As Integer
+        Dim D_m, D_a, db, d As Double
+        Dim D_z As Integer
 
         '値の更新
         D_m = Val(ComboBox_m.Text)
-        D_x = Val(TextBox_a.Text)
-        d = Val(TextBox_pitch.Text)
-        D_i = Val(TextBox_z.Text)
+        D_a = Val(TextBox_a.Text)
+        D_z = Val(TextBox_z.Text)
 
-        d = D_i * D_m
-        db = d * Math.Cos(Gear_Module.deg2rad(D_x))
+        d = D_z * D_m
+        db = d * Math.Cos(Gear_Module.deg2rad(D_a))
         TextBox_pitch.Text = d.ToString()
         TextBox_pitch.Enabled = False
         TextBox_Base.Text = db.ToString()
@@ -163,19 +161,18 @@ Public Class CreateGearForm
     End Sub
 
     Private Sub TextBox_a_TextChanged(sender As Object, e As EventArgs) Handles TextBox_a.TextChanged
-        Dim D_m, D_x, db, d As Double
-        Dim D_i As Integer
+        Dim D_m, D_a, db, d As Double
+        Dim D_z As Integer
 
         '値の更新
         D_m = Val(ComboBox_m.Text)
-        D_x = Val(TextBox_a.Text)
-        d = Val(TextBox_pitch.Text)
-        D_i = Val(TextBox_z.Text)
+        D_a = Val(TextBox_a.Text)
+        D_z = Val(TextBox_z.Text)
 
         ' Pitch diameter is z × m and base diameter is d × cos α, so both labels follow every
         ' change to m, z or α.
-        d = D_i * D_m
-        db = d * Math.Cos(Gear_Module.deg2rad(D_x))
+        d = D_z * D_m
+        db = d * Math.Cos(Gear_Module.deg2rad(D_a))
         TextBox_pitch.Text = d.ToString()
         TextBox_pitch.Enabled = False
         TextBox_Base.Text = db.ToString()
