@@ -267,12 +267,12 @@ Module Gear_Module
             RoundInt = 6
         End If
 
-        ' Worked example with m = 2, z = 20, a = 20°: d = 40, df = 44, da = 35, db = 37.588 and rg
-        ' = 18.794. Since da < db, calType is 0, dr0 = 3.206 and pitch_r = 0.356. The pitch angle
+        ' Worked example with m = 2, z = 20, a = 20°: d = 40, da = 44, df = 35, db = 37.588 and rg
+        ' = 18.794. Since df < db, calType is 0, dr0 = 3.206 and pitch_r = 0.356. The pitch angle
         ' is 18° and s = 3.1416.
         d = z * m
-        df = d + 2 * m
-        da = d - 2.5 * m
+        da = d + 2 * m
+        df = d - 2.5 * m
         db = d * Math.Cos(a_rad)
 
         '基礎円半径を設定
@@ -286,17 +286,17 @@ Module Gear_Module
         ' on the root circle instead. At a 20° pressure angle the root lies inside the base while
         ' z·(1 − cos 20°) < 2.5, so z up to 41 gives calType 0 and z from 42 to 50 gives calType
         ' 1.
-        If da < db Then
+        If df < db Then
             calType = 0
         Else
             calType = 1
         End If
 
         If calType = 0 Then
-            dr0 = (df - db) / 2
+            dr0 = (da - db) / 2
             pitch_r = dr0 / (lop - 1)
         Else
-            dr0 = (df - da) / 2
+            dr0 = (da - df) / 2
             pitch_r = dr0 / (lop - 1)
         End If
 
@@ -377,8 +377,8 @@ Module Gear_Module
         swFile_Log.WriteLine("歯数," + z.ToString)
         swFile_Log.WriteLine("圧力角," + a_deg.ToString)
         swFile_Log.WriteLine("基準ピッチ円直径," + d.ToString)
-        swFile_Log.WriteLine("歯先円直径," + df.ToString)
-        swFile_Log.WriteLine("歯底円直径," + da.ToString)
+        swFile_Log.WriteLine("歯先円直径," + da.ToString)
+        swFile_Log.WriteLine("歯底円直径," + df.ToString)
         swFile_Log.WriteLine("基礎円直径," + db.ToString)
         swFile_Log.WriteLine("歯厚," + s.ToString)
         swFile_Log.WriteLine("歯厚角度," + sang_deg.ToString)
@@ -393,12 +393,8 @@ Module Gear_Module
         calParama.extrudeFlag = extrudeFlag
         calParama.extrudeVal = extrudeVal
         calParama.d = d
-        ' Param.da receives the d + 2m diameter and Param.df the d − 2.5m diameter, which is the
-        ' reverse of the local names. CalcGear, CopyElement and DrawMain read the fields this way
-        ' round, so changing these two lines changes which circle every flank, arc and constraint
-        ' is built on.
-        calParama.da = df
-        calParama.df = da
+        calParama.da = da
+        calParama.df = df
         calParama.db = db
         calParama.rg = rg
         calParama.s = s
