@@ -139,32 +139,13 @@ Module Gear_Module
     End Function
 
 
-    '入力値(コードが説明しやすいように、特殊な名称の接尾字b"base"をつけた)の各項目をチェックし、問題なければCSVファイルを開く
+    '入力値の各項目をチェックし、問題なければCSVファイルを開く
     Public Function VariableSet(ByVal ComboBox_m As ComboBox, ByVal TextBox_z As TextBox,
                         ByVal TextBox_a As TextBox, ByVal TextBox_extrude As TextBox, ByVal CheckBox_extrude As CheckBox)
-        Dim pointArray1b(1) As Gear_Point3DClass
-        Dim pointArray2b(1) As Gear_Point3DClass
-        Dim pr2b(3) As Double
-        Dim p0b As New Gear_Point3DClass
-        Dim p1b As New Gear_Point3DClass
-        Dim p2b As New Gear_Point3DClass
-        Dim startang_degb As Double
-        Dim endang_degb As Double
-        Dim startang_radb As Double
-        Dim endang_radb As Double
-
-        Dim arcendpoint1b(1) As Double
-        Dim arcendpoint2b(1) As Double
-        Dim arcendpoint3b(1) As Double
-        Dim arcendpoint4b(1) As Double
-
-        Dim RetArray(1) As Object
-
         Dim calParama As New Gear_ParamClass
         Dim TempFile As New Gear_TempFileClass
 
         Dim m As Double
-        Dim dx As Double
         Dim a_deg As Double
         Dim a_rad As Double
         Dim d As Double
@@ -1045,7 +1026,6 @@ Module Gear_Module
         Dim myArray(3) As Double
         Dim myX As Double
         Dim myY As Double
-        Dim mydegree As Double
         Dim mydistance As Double
 
         myArray = GetTheta_fai(r, rg)
@@ -1164,11 +1144,6 @@ Module Gear_Module
                      ByVal arcendpoint1() As Double, ByVal arcendpoint2() As Double, ByVal arcendpoint3() As Double, ByVal arcendpoint4() As Double,
                      ByVal swModel As ModelDoc2, ByVal StartPoint As Gear_Point3DClass) As Integer
 
-        Dim Xmin As Double
-        Dim Xmax As Double
-        Dim Ymin As Double
-        Dim Ymax As Double
-        Dim pasce As Double
         Dim sp As New Gear_Point3DClass
         Dim myRetval As Integer
 
@@ -1191,19 +1166,15 @@ Module Gear_Module
     '各要素を描画する関数
     Public Function DrawGeo(ByVal LineArray() As String, ByVal swModel As ModelDoc2, ByVal sp As Gear_Point3DClass, ByVal RoundInt As Integer,
                             ByVal Param As Gear_ParamClass, ByVal StartPoint As Gear_Point3DClass) As Integer
-        Dim plist() As Gear_Point3DClass
         Dim p2 As New Gear_Point3DClass
-        Dim splineNum As Integer
         Dim i As Integer
         Dim ArcPoint As New Gear_Point3DClass
-        Dim SketchPoInt(1) As SketchPoint
         Dim ArcSType As Short
         Dim swSketchManager As SketchManager
         Dim newSeg As SketchSegment
         Dim swSketch As Sketch
 
         Dim GeoSetRet() As Gear_GeoSetClass
-        Dim GeoArrayNum As Integer
 
         Dim SSegCount As Integer = -1
         Dim SSeg() As SketchSegment = Nothing
