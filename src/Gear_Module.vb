@@ -1030,21 +1030,17 @@ Module Gear_Module
 
         myArray = GetTheta_fai(r, rg)
 
-        Dim mya0 As Double = myArray(0)
-        Dim mya1 As Double = myArray(1)
-        Dim mya2 As Double = myArray(2)
-        Dim mya3 As Double = myArray(3)
-        Dim mya4 As Double
-        Dim mya5 As Double
+        Dim rollAng As Double
+        Dim rollAng_deg As Double
 
-        mya4 = mya0 + mya2
-        mya5 = rad2deg(mya4)
+        rollAng = myArray(0) + myArray(2)
+        rollAng_deg = rad2deg(rollAng)
         ' The roll angle θ + inv θ equals tan θ, so the logged point lies on the involute at
         ' radius r and its distance is r.
-        myX = rg * (Math.Cos(mya4) + mya4 * Math.Sin(mya4))
-        myY = rg * (Math.Sin(mya4) - mya4 * Math.Cos(mya4))
+        myX = rg * (Math.Cos(rollAng) + rollAng * Math.Sin(rollAng))
+        myY = rg * (Math.Sin(rollAng) - rollAng * Math.Cos(rollAng))
         mydistance = getdistance(0, 0, myX, myY)
-        swFile2.WriteLine(s0 + "," + r.ToString + ",角度," + mya1.ToString + "," + mya3.ToString() + ",X," + myX.ToString + ",Y," + myY.ToString() + "," + mya5.ToString + ",距離," + mydistance.ToString)
+        swFile2.WriteLine(s0 + "," + r.ToString + ",角度," + myArray(1).ToString + "," + myArray(3).ToString() + ",X," + myX.ToString + ",Y," + myY.ToString() + "," + rollAng_deg.ToString + ",距離," + mydistance.ToString)
 
     End Sub
 
@@ -1056,20 +1052,20 @@ Module Gear_Module
     ''' </summary>
     Public Function GetTheta_fai(ByVal r As Double, ByVal rg As Double) As Double()
         Dim TheFai(3) As Double
-        Dim myTanTheta As Double
-        Dim myTheta As Double
-        Dim myTanFai As Double
-        Dim myFai As Double
+        Dim myTheta_rad As Double
+        Dim myTheta_deg As Double
+        Dim myFai_rad As Double
+        Dim myFai_deg As Double
 
 
-        myTanTheta = Math.Atan(Math.Sqrt(r ^ 2 - rg ^ 2) / rg)
-        myTheta = rad2deg(myTanTheta)
-        myTanFai = Math.Tan(myTanTheta) - myTanTheta
-        myFai = rad2deg(myTanFai)
-        TheFai(0) = myTanTheta
-        TheFai(1) = myTheta
-        TheFai(2) = myTanFai
-        TheFai(3) = myFai
+        myTheta_rad = Math.Atan(Math.Sqrt(r ^ 2 - rg ^ 2) / rg)
+        myTheta_deg = rad2deg(myTheta_rad)
+        myFai_rad = Math.Tan(myTheta_rad) - myTheta_rad
+        myFai_deg = rad2deg(myFai_rad)
+        TheFai(0) = myTheta_rad
+        TheFai(1) = myTheta_deg
+        TheFai(2) = myFai_rad
+        TheFai(3) = myFai_deg
         Return TheFai
 
 
@@ -1747,12 +1743,12 @@ Module Gear_Module
     Public Function CalcGear(ByVal Param As Gear_ParamClass, ByVal TempFile As Gear_TempFileClass) As Object
         Dim r As Double
         Dim TheFaiBuf(3) As Double
-        Dim tanTheta As Double
-        Dim theta As Double
-        Dim tanFai As Double
-        Dim fai As Double
-        Dim invAng As Double
-        Dim invAng_deg As Double
+        Dim theta_rad As Double
+        Dim theta_deg As Double
+        Dim fai_rad As Double
+        Dim fai_deg As Double
+        Dim rollAng As Double
+        Dim rollAng_deg As Double
         Dim endTheta As Double
         Dim EndStartTheta As Double
         Dim pointArray1() As Gear_Point3DClass
@@ -1801,14 +1797,14 @@ Module Gear_Module
 
         TheFaiBuf = GetTheta_fai(r, Param.rg)
 
-        tanFai = TheFaiBuf(2)
-        fai = TheFaiBuf(3)
+        fai_rad = TheFaiBuf(2)
+        fai_deg = TheFaiBuf(3)
 
         ' This angle is the involute angle at the pitch circle plus half the tooth angle. Rotating
         ' the flank back by it puts its pitch-circle point at −sang/2, and the mirrored flank's
         ' point at +sang/2. The tooth is then symmetric about +X with pitch thickness s. For 20°,
         ' z = 20: 0.014904 + 0.078540 = 0.093444 rad (5.354°).
-        EndStartTheta = tanFai + Param.sang_rad / 2
+        EndStartTheta = fai_rad + Param.sang_rad / 2
 
         endTheta = rad2deg(EndStartTheta)
         TempFile.swFile_Log.WriteLine("回転角度," + endTheta.ToString)
@@ -1847,20 +1843,20 @@ Module Gear_Module
                 End If
             End If
 
-            ' atan(sqrt(r² − rg²) / rg) is the pressure angle at radius r. invAng = theta + (tan
+            ' atan(sqrt(r² − rg²) / rg) is the pressure angle at radius r. rollAng = theta + (tan
             ' theta − theta) equals tan theta, the roll angle of the involute point at that
             ' radius, and that point's polar angle is inv theta. r must not be below rg, or Sqrt
             ' gives NaN.
-            tanTheta = Math.Atan(Math.Sqrt(r ^ 2 - Param.rg ^ 2) / Param.rg)
-            theta = rad2deg(tanTheta)
-            tanFai = Math.Tan(tanTheta) - tanTheta
-            fai = rad2deg(tanFai)
-            invAng = tanTheta + tanFai
-            invAng_deg = rad2deg(invAng)
+            theta_rad = Math.Atan(Math.Sqrt(r ^ 2 - Param.rg ^ 2) / Param.rg)
+            theta_deg = rad2deg(theta_rad)
+            fai_rad = Math.Tan(theta_rad) - theta_rad
+            fai_deg = rad2deg(fai_rad)
+            rollAng = theta_rad + fai_rad
+            rollAng_deg = rad2deg(rollAng)
 
-            TempFile.swFile_Log.WriteLine("半径," + r.ToString + ",角度," + theta.ToString + "," + fai.ToString + "," + invAng_deg.ToString)
-            endpx = Param.rg * (Math.Cos(invAng) + invAng * Math.Sin(invAng))
-            endpy = Param.rg * (Math.Sin(invAng) - invAng * Math.Cos(invAng))
+            TempFile.swFile_Log.WriteLine("半径," + r.ToString + ",角度," + theta_deg.ToString + "," + fai_deg.ToString + "," + rollAng_deg.ToString)
+            endpx = Param.rg * (Math.Cos(rollAng) + rollAng * Math.Sin(rollAng))
+            endpy = Param.rg * (Math.Sin(rollAng) - rollAng * Math.Cos(rollAng))
             cp = RotatePoint(endpx, endpy, EndStartTheta * -1)
 
             endpx = cp.x
