@@ -40,7 +40,7 @@ Module Gear_Module
 
         Dim calParam As Gear_ParamClass
         Dim TempFile As Gear_TempFileClass
-        Dim MyPlanetype As Integer
+        Dim RetCode As Integer
         Dim DrawGearRetval As Object
         Dim DrawGearRetArray(1) As Object
 
@@ -52,8 +52,8 @@ Module Gear_Module
         ' VariableSet returns Nothing after showing a message, and also silently when dr0 < Tol1.
         ' Both cases become −1.
         If VariableSetRetval Is Nothing Then
-            MyPlanetype = -1
-            DrawGearRetArray(0) = MyPlanetype
+            RetCode = -1
+            DrawGearRetArray(0) = RetCode
             Return DrawGearRetArray
         Else
             calParam = VariableSetRetval(0)
@@ -69,8 +69,8 @@ Module Gear_Module
             TempFile.swFile_ARC.Close()
             TempFile.swFile_Log.Close()
             MessageBox.Show("インボリュート図形が交差します。パラメータを見直して下さい", "標準平歯車作成ツール", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-            MyPlanetype = -2
-            DrawGearRetArray(0) = MyPlanetype
+            RetCode = -2
+            DrawGearRetArray(0) = RetCode
             Return DrawGearRetArray
         Else
             pointArray1 = CalGearRetArray(0)
@@ -95,7 +95,7 @@ Module Gear_Module
 
             '一時ファイルの書き込み終了
             TempFile.swFile_SP.Close()
-            ' All writers are closed here, including SP above, before mergeFIle reopens the files
+            ' All writers are closed here, including SP above, before MergeFile reopens the files
             ' for reading. Closing flushes their buffered rows.
             TempFile.swFile_Line.Close()
             TempFile.swFile_ARC.Close()
@@ -103,7 +103,7 @@ Module Gear_Module
 
 
             '一時ファイルを結合する
-            mergeFIle(TempFile)
+            MergeFile(TempFile)
 
             '一時ファイルを全て作成後に開始
             ' 作図用の3次曲線を作図するプロシージャを実行する
@@ -125,14 +125,14 @@ Module Gear_Module
             ' A drawing that stopped, −1 for no active sketch or −2 for existing sketch geometry,
             ' maps to −3.
             If DrawGearRetval(0) < 0 Then
-                MyPlanetype = -3
+                RetCode = -3
             End If
         End If
 
         ' Element 0 of the result is the code: 0 drawn, −1 input rejected, −2 flanks intersect, −3
         ' drawing stopped (no active sketch, or geometry already in it). Element 1 is the DrawMain
         ' result, or Nothing if drawing never ran.
-        DrawGearRetArray(0) = MyPlanetype
+        DrawGearRetArray(0) = RetCode
         DrawGearRetArray(1) = DrawGearRetval
 
         MakeGear = DrawGearRetArray
@@ -242,7 +242,7 @@ Module Gear_Module
         '面時台において、動的処理となりうる条件分岐に対する処理条件値
         Dim calType As Integer
         Dim RoundInt As Integer = 0
-        ' Coordinates in mm are rounded to 6 decimal places in SetElelement, SetArc2 and
+        ' Coordinates in mm are rounded to 6 decimal places in SetElement, SetArc2 and
         ' SetSpline.
         If RoundInt < 6 Then
             RoundInt = 6
@@ -443,8 +443,8 @@ Module Gear_Module
         Dim swFeature As Feature
         Dim swFeatureName As String
 
-        ' This relies on the sketch just drawn being the last feature added. Setsg1–Setsg4 need an
-        ' active sketch and return 1–4 without one.
+        ' This relies on the sketch just drawn being the last feature added. SetCoradial,
+        ' SetConcentric, SetDiameterDim and SetFixed need an active sketch and return 1–4 without one.
         swFeature = swModel.Extension.GetLastFeatureAdded
         swFeatureName = swFeature.Name
 
@@ -456,20 +456,20 @@ Module Gear_Module
 
 
         '歯底円と歯先円に原点との同心拘束を設定する
-        sg1 = Setsg2(swModel, Param.df * 0.5)
+        sg1 = SetConcentric(swModel, Param.df * 0.5)
 
-        sg2 = Setsg2(swModel, Param.da * 0.5)
+        sg2 = SetConcentric(swModel, Param.da * 0.5)
 
         '歯底円と歯先円に同半径拘束を設定する
-        sg3 = Setsg1(swModel, Param.df * 0.5)
+        sg3 = SetCoradial(swModel, Param.df * 0.5)
 
-        sg4 = Setsg1(swModel, Param.da * 0.5)
+        sg4 = SetCoradial(swModel, Param.da * 0.5)
 
         ' Dimensions and the fix relation are added only when the caller passes flag 1.
         If SetRelationsFlag1 = 1 Then
-            Setsg3(iswApp, swModel, Param.d * 0.5, Param.d * -0.25, 0)
-            Setsg3(iswApp, swModel, Param.df * 0.5, Param.df * 0.25, 0)
-            Setsg3(iswApp, swModel, Param.da * 0.5, Param.df * 0.25, Param.df * 0.25)
+            SetDiameterDim(iswApp, swModel, Param.d * 0.5, Param.d * -0.25, 0)
+            SetDiameterDim(iswApp, swModel, Param.df * 0.5, Param.df * 0.25, 0)
+            SetDiameterDim(iswApp, swModel, Param.da * 0.5, Param.df * 0.25, Param.df * 0.25)
         End If
 
         '追加してよいのかはわからないが、未追加だったリレーションを設定
@@ -477,7 +477,7 @@ Module Gear_Module
         If SetRelationsFlag2 = 1 Then
 
             'スケッチ内の図形すべてを固定するリレーションを追加
-            Setsg4(swModel)
+            SetFixed(swModel)
         End If
 
         'sg1,sg2,sg3,sg4変数は戻り値がそうなっているに過ぎず、0以外にエラーはない
@@ -497,7 +497,7 @@ Module Gear_Module
 
 
     'スケッチ内の形状をすべて固定するリレーションを追加する
-    Public Function Setsg4(swModel As ModelDoc2) As Integer
+    Public Function SetFixed(swModel As ModelDoc2) As Integer
 
         ' Every segment, including the construction pitch circle, is selected and then fixed.
         Dim swSelMan As SelectionMgr = swModel.SelectionManager
@@ -535,7 +535,7 @@ Module Gear_Module
     End Function
 
     'X,Y座標を設定する
-    Public Function Setsg3(ByVal iswApp As SldWorks, ByVal swModel As ModelDoc2, ByVal r1 As Double, ByVal dimx As Double, ByVal dimy As Double) As Integer
+    Public Function SetDiameterDim(ByVal iswApp As SldWorks, ByVal swModel As ModelDoc2, ByVal r1 As Double, ByVal dimx As Double, ByVal dimy As Double) As Integer
 
         Dim swSelMan As SelectionMgr = swModel.SelectionManager
         Dim swSketch As Sketch
@@ -593,7 +593,7 @@ Module Gear_Module
     End Function
 
     '各円の中心に原点拘束を設定する
-    Public Function Setsg2(ByVal swModel As ModelDoc2, ByVal r1 As Double) As Integer
+    Public Function SetConcentric(ByVal swModel As ModelDoc2, ByVal r1 As Double) As Integer
 
         Dim swSelMan As SelectionMgr = swModel.SelectionManager
         Dim swSketch As Sketch
@@ -649,7 +649,7 @@ Module Gear_Module
     End Function
 
     '各円に同半径拘束を設定する
-    Public Function Setsg1(ByVal swModel As ModelDoc2, ByVal r1 As Double) As Integer
+    Public Function SetCoradial(ByVal swModel As ModelDoc2, ByVal r1 As Double) As Integer
 
         Dim swSelMan As SelectionMgr = swModel.SelectionManager
         Dim swSketch As Sketch
@@ -1084,7 +1084,7 @@ Module Gear_Module
     End Function
 
     'ファイルを指定の順番に読み込み、ひとつのファイルに結合する
-    Public Sub mergeFIle(ByVal TempFile As Gear_TempFileClass)
+    Public Sub MergeFile(ByVal TempFile As Gear_TempFileClass)
 
         Dim readLine1 As String
         Dim addnum As Integer
@@ -1175,12 +1175,11 @@ Module Gear_Module
         Dim SSegCount As Integer = -1
         Dim SSeg() As SketchSegment = Nothing
 
-        Dim RetcPoInt As Integer = Nothing
-        RetcPoInt = 0
+        Dim RetCode As Integer = 0
         '各要素の図形を取得
         If Not LineArray Is Nothing Then
 
-            GeoSetRet = SetElelement(LineArray, RoundInt)
+            GeoSetRet = SetElement(LineArray, RoundInt)
 
             swSketchManager = swModel.SketchManager
 
@@ -1192,8 +1191,8 @@ Module Gear_Module
                 '現在のスケッチ面内に既存の作図がないことを確認する
                 If CheckSketch(swModel) = False Then
                     MessageBox.Show("スケッチ内に既存要素があるため作図は中止します", "標準平歯車作成ツール", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-                    RetcPoInt = -2
-                    DrawGeo = RetcPoInt
+                    RetCode = -2
+                    DrawGeo = RetCode
                     Exit Function
 
                 End If
@@ -1223,8 +1222,8 @@ Module Gear_Module
                 swSketch = swModel.GetActiveSketch()
                 If swSketch Is Nothing Then
                     MessageBox.Show("平面が選択されていません", "標準平歯車作成ツール", MessageBoxButtons.OK, MessageBoxIcon.Error, MessageBoxDefaultButton.Button1, MessageBoxOptions.DefaultDesktopOnly)
-                    RetcPoInt = -1
-                    Return RetcPoInt
+                    RetCode = -1
+                    Return RetCode
                 End If
 
                 Select Case EntityType
@@ -1311,7 +1310,7 @@ Module Gear_Module
             Next
             swModel.SetAddToDB(False)
         End If
-        DrawGeo = RetcPoInt
+        DrawGeo = RetCode
 
     End Function
 
@@ -1358,7 +1357,7 @@ Module Gear_Module
     End Function
 
     '円弧のXZ座標を元に他の値を求める
-    Public Function SetElelement(ByVal LineArray() As String, ByVal Roundint As Integer) As Gear_GeoSetClass()
+    Public Function SetElement(ByVal LineArray() As String, ByVal Roundint As Integer) As Gear_GeoSetClass()
         Dim tp() As String
         Dim EntityType As String
         Dim tempPoint1 As New Gear_Point3DClass
@@ -1455,7 +1454,7 @@ Module Gear_Module
 
         Next
 
-        SetElelement = RetGeoArray
+        SetElement = RetGeoArray
 
     End Function
 
@@ -1782,7 +1781,7 @@ Module Gear_Module
 
         Dim StartPoint As New Gear_Point3DClass
 
-        ' Each "BSPLINE,n" header must be followed by exactly n "x,y" rows, because SetElelement
+        ' Each "BSPLINE,n" header must be followed by exactly n "x,y" rows, because SetElement
         ' reads the count and consumes that many rows.
         myLineStr = "BSPLINE," + Param.lop.ToString
         TempFile.swFile_SP.WriteLine(myLineStr)
