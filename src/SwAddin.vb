@@ -135,8 +135,6 @@ Public Class SwAddin
     ''' check, and menus are added only after both pass.
     ''' </summary>
     Public Function ConnectToSW(ByVal ThisSW As Object, ByVal Cookie As Integer) As Boolean Implements SolidWorks.Interop.swpublished.SwAddin.ConnectToSW
-        Dim d As Date = CDate("2010/03/01")
-
         Ckit.swApplication = ThisSW
         iSwApp = ThisSW
         addinID = Cookie
@@ -258,16 +256,8 @@ Public Class SwAddin
         Dim thisAssembly As System.Reflection.Assembly
         Dim cmdGroup As SolidWorks.Interop.sldworks.CommandGroup
 
-        Dim iconList(2) As Integer
-
-        Const mainCmdGroupID As Integer = 0
-
         Const menuText As String = "Pririmex_SW_InvGear"
         Const tabText As String = "Pririmex_SW_InvGear"
-
-        iconList(0) = 2
-        iconList(1) = 3
-        iconList(2) = 1
 
         thisAssembly = System.Reflection.Assembly.GetAssembly(Me.GetType())
 
@@ -309,7 +299,7 @@ Public Class SwAddin
 
         ' Gear and GearEnable are callback names resolved on this class through
         ' SetAddinCallbackInfo. Renaming either method breaks the command and the menu item.
-        cmdGroup.AddCommandItem2("標準平歯車作成ツール", -1, "標準平歯車モデルを作成します。", "標準平歯車作成ツール", -1, "Gear", "GearEnable", 0, cmdIndex)
+        cmdGroup.AddCommandItem2("標準平歯車作成ツール", -1, "標準平歯車モデルを作成します。", "標準平歯車作成ツール", -1, "Gear", "GearEnable", mainItemID1, cmdIndex)
 
         cmdGroup.HasToolbar = True
         cmdGroup.HasMenu = True
