@@ -1627,7 +1627,7 @@ Module Gear_Module
         Dim p1 As Gear_Point3DClass
         Dim p2 As Gear_Point3DClass
 
-        '2-歯先円(da)の座標を回転し、割り出し、ファイルに書く
+        '歯先円(da)の座標を回転し、割り出し、ファイルに書く
         '要素数のデータを書き込む
         'ここは歯数設定によって変化する
         For i = 1 To Param.z - 1
@@ -1790,7 +1790,7 @@ Module Gear_Module
         StartPoint.y = 0
 
 
-        '3-歯底円歯曲線の座標計算
+        '歯底円歯曲線の座標計算
         r = Param.d / 2
         LogWrite1(r, Param.rg, TempFile.swFile_Log, "基準ピッチ円半径")
 
@@ -1918,7 +1918,6 @@ Module Gear_Module
         endang_rad = ArcAng.endAng
         endang_deg = rad2deg(endang_rad)
 
-        '送り4-3
 
 
         myLineStr = "ARC," + StartPoint.x.ToString + "," + StartPoint.y.ToString + "," + (Param.da / 2).ToString() + "," + startang_deg.ToString() + "," + endang_deg.ToString()
@@ -1954,7 +1953,6 @@ Module Gear_Module
         myLineStr = "ARC," + StartPoint.x.ToString + "," + StartPoint.y.ToString + "," + (Param.df / 2).ToString() + "," + startang_deg.ToString() + "," + endang_deg.ToString()
         TempFile.swFile_ARC.WriteLine(myLineStr)
 
-        '3-4
         '配列に歯底円ASTARTポイントを設定する
 
 

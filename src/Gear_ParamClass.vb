@@ -5,17 +5,17 @@
 Public Class Gear_ParamClass
     Public m As Double          '入力値：モジュール
     Public z As Integer
-    Public a_deg As Double      '入力値：螺旋角(degree)
-    Public a_rad As Double      '計算値：螺旋角(radian)
-    Public extrudeFlag As Integer '入力値：押し出し方法(0:片側、1:両側)
+    Public a_deg As Double      '入力値：圧力角(degree)
+    Public a_rad As Double      '計算値：圧力角(radian)
+    Public extrudeFlag As Integer '入力値：押し出し有無(0:なし、1:あり)
     Public extrudeVal As Double '入力値：押し出し長さ
 
     Public d  As Double         '計算値：基準ピッチ円直径
     Public da As Double         '計算値：歯先円直径
     Public df As Double         '計算値：歯底円直径
-    Public db As Double         '計算値：基準円直径
+    Public db As Double         '計算値：基礎円直径
     Public rg As Double         '計算値：基礎円半径
-    Public s As Double          '計算値：基準円上のかみあいピッチ
+    Public s As Double          '計算値：基準ピッチ円上の歯厚
 
     Public dr0 As Double        '計算値：基準ラック長
     Public pitch_r As Double
