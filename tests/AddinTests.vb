@@ -5,7 +5,7 @@ Imports SolidWorks.Interop.swconst
 Imports Xunit
 
 ''' <summary>
-''' J1–J5, J8 and J9: the add-in's life in the SolidWorks stand-in. The licence library refuses
+''' The add-in's life in the SolidWorks stand-in. The licence library refuses
 ''' every call, so each test begins behind the licence check.
 ''' </summary>
 Public Class AddinTests

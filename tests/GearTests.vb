@@ -5,7 +5,7 @@ Imports SolidWorks.Interop.sldworks
 Imports Xunit
 
 ''' <summary>
-''' J6 and J7: the gear dialog and the gear it draws, on a part of the SolidWorks stand-in that
+''' The gear dialog and the gear it draws, on a part of the SolidWorks stand-in that
 ''' ConnectToSW handed to the add-in (the licence refuses it, as it must).
 ''' </summary>
 Public Class GearTests
