@@ -1207,8 +1207,8 @@ Module Gear_Module
             For i = 0 To UBound(GeoSetRet)
                 Dim EntityType As Integer
                 Dim SpLineArray() As Gear_Point3DClass
-                Dim StartPointToripple As Gear_Point3DClass
-                Dim EndPointToripple As Gear_Point3DClass
+                Dim SegStartPoint As Gear_Point3DClass
+                Dim SegEndPoint As Gear_Point3DClass
                 Dim arrayNum As Integer
                 Dim swSketchSPArray As Object
                 Dim myIndex As Integer
@@ -1216,8 +1216,8 @@ Module Gear_Module
                 EntityType = GeoSetRet(i).EntityType
                 'EntityTypeは、現状直線、円弧、Y軸ミラー直線、Y軸ミラー円弧、また応用で3次曲線がセットされる値が異なる場合がある。
                 SpLineArray = Nothing
-                StartPointToripple = New Gear_Point3DClass
-                EndPointToripple = New Gear_Point3DClass
+                SegStartPoint = New Gear_Point3DClass
+                SegEndPoint = New Gear_Point3DClass
 
                 swSketch = swModel.GetActiveSketch()
                 If swSketch Is Nothing Then
@@ -1230,14 +1230,14 @@ Module Gear_Module
                     Case 1
                         ' The offset and coordinates are in mm, and Tol1 converts them to metres
                         ' for the API.
-                        StartPointToripple.x = (sp.x + GeoSetRet(i).StartPoint.x) * Tol1
-                        StartPointToripple.y = (sp.y + GeoSetRet(i).StartPoint.y) * Tol1
-                        EndPointToripple.x = (sp.x + GeoSetRet(i).EndPoint.x) * Tol1
-                        EndPointToripple.y = (sp.y + GeoSetRet(i).EndPoint.y) * Tol1
+                        SegStartPoint.x = (sp.x + GeoSetRet(i).StartPoint.x) * Tol1
+                        SegStartPoint.y = (sp.y + GeoSetRet(i).StartPoint.y) * Tol1
+                        SegEndPoint.x = (sp.x + GeoSetRet(i).EndPoint.x) * Tol1
+                        SegEndPoint.y = (sp.y + GeoSetRet(i).EndPoint.y) * Tol1
 
 
                         swSketchSPArray = swSketch.GetSketchPoints()
-                        newSeg = swSketchManager.CreateLine(StartPointToripple.x, StartPointToripple.y, 0, EndPointToripple.x, EndPointToripple.y, 0)
+                        newSeg = swSketchManager.CreateLine(SegStartPoint.x, SegStartPoint.y, 0, SegEndPoint.x, SegEndPoint.y, 0)
                         SSegCount += 1
                         ReDim Preserve SSeg(SSegCount)
                         SSeg(SSegCount) = newSeg
@@ -1252,11 +1252,11 @@ Module Gear_Module
                         ArcPoint.x = sp.x + GeoSetRet(i).CenterPoint.x
                         ArcPoint.y = sp.y + GeoSetRet(i).CenterPoint.y
 
-                        StartPointToripple.x = sp.x + GeoSetRet(i).StartPoint.x
-                        StartPointToripple.y = sp.y + GeoSetRet(i).StartPoint.y
+                        SegStartPoint.x = sp.x + GeoSetRet(i).StartPoint.x
+                        SegStartPoint.y = sp.y + GeoSetRet(i).StartPoint.y
 
-                        EndPointToripple.x = sp.x + GeoSetRet(i).EndPoint.x
-                        EndPointToripple.y = sp.y + GeoSetRet(i).EndPoint.y
+                        SegEndPoint.x = sp.x + GeoSetRet(i).EndPoint.x
+                        SegEndPoint.y = sp.y + GeoSetRet(i).EndPoint.y
 
                         '上のケースはfor文内で一定だが、動作しているためコードはひとつに保つ
                         ArcSType = 1
@@ -1265,8 +1265,8 @@ Module Gear_Module
                         ' Direction 1 draws counter-clockwise from start to end, matching
                         ' SetArcAng with rot 1, which computed every arc's angles.
                         newSeg = swSketchManager.CreateArc(ArcPoint.x * Tol1, ArcPoint.y * Tol1, 0,
-                                                   StartPointToripple.x * Tol1, StartPointToripple.y * Tol1, 0,
-                                                   EndPointToripple.x * Tol1, EndPointToripple.y * Tol1, 0,
+                                                   SegStartPoint.x * Tol1, SegStartPoint.y * Tol1, 0,
+                                                   SegEndPoint.x * Tol1, SegEndPoint.y * Tol1, 0,
                                                    ArcSType)
 
 
@@ -1299,10 +1299,10 @@ Module Gear_Module
                         swSketch = swModel.GetActiveSketch()
                         swSketchSPArray = swSketch.GetSketchPoints()
 
-                        StartPointToripple.x = SpLineArray(0).x * Tol1
-                        StartPointToripple.y = SpLineArray(0).y * Tol1
-                        EndPointToripple.x = SpLineArray(UBound(SpLineArray)).x * Tol1
-                        EndPointToripple.y = SpLineArray(UBound(SpLineArray)).y * Tol1
+                        SegStartPoint.x = SpLineArray(0).x * Tol1
+                        SegStartPoint.y = SpLineArray(0).y * Tol1
+                        SegEndPoint.x = SpLineArray(UBound(SpLineArray)).x * Tol1
+                        SegEndPoint.y = SpLineArray(UBound(SpLineArray)).y * Tol1
 
                 End Select
 
